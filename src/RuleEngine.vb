@@ -374,6 +374,10 @@ Public Class RuleEngine
                         kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
                     End If
                 End If
+                'filling in the buffer the shift
+                If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT_SHIFTER)) IsNot Nothing Then
+                    kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT_SHIFTER)).code
+                End If
                 'CASE OF CONSONANT WITH SUBSCRIPT------>
             Else
                 ' Cluster without two subscripts: only the base consonant is swapped for its
@@ -387,10 +391,6 @@ Public Class RuleEngine
                     End If
                 End If
                 kcbuffers &= Me.fillSubscriptBuffer(kh, srn, index)
-            End If
-            'filling in the buffer the shift
-            If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT_SHIFTER)) IsNot Nothing Then
-                kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT_SHIFTER)).code
             End If
             Return kcbuffers
         Catch ex As Exception
