@@ -332,8 +332,7 @@ Public Class RuleEngine
 
                     ' RIGHT_NOT_EXIST: a first subscript equal to the rule's left-hand
                     ' subscript is left out; any other first subscript is converted as above.
-                    ' The second subscript is kept under the same test, which is made on the
-                    ' first subscript's code.
+                    ' The second subscript is left out under the same test on its own code.
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)) IsNot Nothing AndAlso _
                     kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code <> Me.subscriptRules(srn).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
                         If DirectCast(kccgen.chrRecognizer.getCharacter(CChar(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code)), PLCKCCDetector.Consonant).CoChar <> Chr(0) Then
@@ -343,7 +342,7 @@ Public Class RuleEngine
                         End If
                     End If
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)) IsNot Nothing AndAlso _
-                    kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code <> Me.subscriptRules(srn).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
+                    kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code <> Me.subscriptRules(srn).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
                         kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
                     End If
                 Else

@@ -167,6 +167,14 @@ Public Class RuleEngineTests
     End Sub
 
     <Fact>
+    Public Sub SoundShiftLeavesOutEachSubscriptEqualToTheRule()
+        Dim e = Load("2 %ត*** = @_@@@", "3 %**** = ^@@@@")
+        Assert.Equal({"កបា", "កពា"}, Outputs(e, _
+            Cluster(SOUND_A, CONSONANT, "ក"c, SUB_SCRIPT1, "ត"c, SUB_SCRIPT2, "ប"c, VOWEL, "ា"c), _
+            Cluster(SOUND_A, CONSONANT, "ក"c, SUB_SCRIPT1, "ប"c, SUB_SCRIPT2, "ត"c, VOWEL, "ា"c)))
+    End Sub
+
+    <Fact>
     Public Sub ReallyMatchDropsAlternateSoundRulesWithoutACoChar()
         Dim e = Load("1 %**** = ^@@@@", "2 %+*** = @@@@@", "3 %**** = ^@@@@")
         Dim pruned = Function(k As KCCBuffer) As Integer()
