@@ -118,9 +118,10 @@ Public Class RuleEngine
             ' Any failure above is rethrown as a plain Exception carrying only the message.
             ' Callers therefore cannot tell a missing file from a malformed line by exception
             ' type.
-            r.Close()
         Catch ex As Exception
             Throw New System.Exception(ex.Message)
+        Finally
+            If r IsNot Nothing Then r.Close()
         End Try
     End Sub
     ''' <summary>
@@ -221,8 +222,8 @@ Public Class RuleEngine
     ''' The If/ElseIf chain only tests whether at least one matched rule has
     ''' RIGHT_ALTERNATESOUND in the consonant column of its first mapping row; if none does, the
     ''' Sub exits without changes. Otherwise, when the base slot holds a Consonant whose CoChar
-    ''' is Chr(0), every rule number with that mapping is set to -1. The new values reach the
-    ''' caller through ByRef.
+    ''' is Chr(0), or an IndependentVowel, every rule number with that mapping is set to -1.
+    ''' The new values reach the caller through ByRef.
     ''' </summary>
     Public Sub filterShiftSound(ByRef crn As Int32, _
     ByRef srn As Int32, ByRef vrn As Int32, ByVal kh As KCCBuffer)
@@ -242,10 +243,11 @@ Public Class RuleEngine
             Else
                 Exit Sub
             End If
-            ' TypeOf is False both for an empty slot and for an IndependentVowel. In those
-            ' cases the rule numbers are kept and fillBuffer takes the sound-shift path.
-            If TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.Consonant AndAlso _
-              DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), Consonant).CoChar = Chr(0) Then
+            ' An IndependentVowel has no CoChar either, so its rule numbers are reset too. For
+            ' an empty slot the rule numbers are kept and fillBuffer takes the sound-shift path.
+            If (TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.Consonant AndAlso _
+              DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), Consonant).CoChar = Chr(0)) OrElse _
+              TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.IndependentVowel Then
                 If vrn <> -1 AndAlso Me.vowelRules(vrn).mapping(0, _
                 CInt(RuleConsInfo.CONSONANT)) = _
                 RuleConsInfo.RIGHT_ALTERNATESOUND Then
@@ -380,14 +382,18 @@ Public Class RuleEngine
                 'CASE OF CONSONANT WITH SUBSCRIPT------>
             Else
                 ' Cluster without two subscripts: only the base consonant is swapped for its
-                ' CoChar, and this DirectCast requires the slot to hold a Consonant. The
-                ' subscripts, shifter and ZWJ then come from fillSubscriptBuffer.
+                ' CoChar, and this DirectCast requires the slot to hold a Consonant. The robat
+                ' follows it, and the subscripts, shifter and ZWJ then come from
+                ' fillSubscriptBuffer.
                 If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) IsNot Nothing Then
                     If DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), PLCKCCDetector.Consonant).CoChar <> Chr(0) Then
                         kcbuffers += DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), PLCKCCDetector.Consonant).CoChar
                     Else
                         kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)).code
                     End If
+                End If
+                If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.ROBAT)) IsNot Nothing Then
+                    kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.ROBAT)).code
                 End If
                 kcbuffers &= Me.fillSubscriptBuffer(kh, srn, index)
             End If
@@ -460,13 +466,15 @@ Public Class RuleEngine
                 End If
                 ' temp selects one of three outcomes. RIGHT_NOT_EXIST writes no consonant,
                 ' though the robat is still appended below. RIGHT_SAME copies the cluster's
-                ' own consonant, and any other value writes that mapped character.
+                ' own consonant, as does RIGHT_ALTERNATESOUND, which reaches here only for a
+                ' cluster with two subscripts, where fillmainblock shifts the first subscript.
+                ' Any other value writes that mapped character.
                 temp = Me.consonantRules(ruleNumber).mapping(cbIndex, _
                 CInt(RuleConsInfo.CONSONANT))
                 '<----------- CASE DECOMPOSING-------->
                 If temp = RuleConsInfo.RIGHT_NOT_EXIST Then
                     '<--------- CASE COMPOSITION---------->
-                ElseIf temp = RuleConsInfo.RIGHT_SAME Then
+                ElseIf temp = RuleConsInfo.RIGHT_SAME OrElse temp = RuleConsInfo.RIGHT_ALTERNATESOUND Then
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) IsNot Nothing Then
                         If TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.IndependentVowel Then
                             conbuffers += DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), IndependentVowel).SimSound
@@ -753,11 +761,10 @@ Public Class RuleEngine
                         End If
                     End If
                 Else
-                    ' There is no TypeOf check here, so a filled base slot must hold a
-                    ' Consonant; any other type makes DirectCast throw, and the Catch rethrows
-                    ' it.
-                    If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) IsNot Nothing AndAlso _
-                    DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), Consonant).CoChar = Chr(0) Then
+                    ' As in filterShiftSound, an IndependentVowel base has no CoChar either.
+                    If (TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.Consonant AndAlso _
+                    DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), Consonant).CoChar = Chr(0)) OrElse _
+                    TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.IndependentVowel Then
                         If vrn <> -1 AndAlso Me.vowelRules(vrn).mapping(0, _
                         CInt(RuleConsInfo.CONSONANT)) = RuleConsInfo.RIGHT_ALTERNATESOUND Then
                             vrn = -1
@@ -805,6 +812,8 @@ Public Class RuleEngine
             Return False
         Catch ex As Exception
             Throw New Exception(ex.Message)
+        Finally
+            If r IsNot Nothing Then r.Close()
         End Try
     End Function
 

@@ -158,12 +158,18 @@ Public Class RuleEngineTests
     <Fact>
     Public Sub SoundShiftWritesCoCharsOrFallsBackWithoutOne()
         Dim e = Load("3 %**** = ^@@@@")
-        ' With two subscripts the first one is shifted; ង has no CoChar, so its cluster is copied.
-        Assert.Equal({"គា", "ងា", "ព៊", "កទម"}, Outputs(e, _
+        ' With two subscripts the first one is shifted; ង has no CoChar, so its cluster is copied, and
+        ' so is an independent vowel, as its SimSound. The robat stays after the shifted consonant.
+        Assert.Equal({"គា", "ងា", "ព៊", "កទម", "គ៌ា", "អិ"}, Outputs(e, _
             Cluster(SOUND_A, CONSONANT, "ក"c, VOWEL, "ា"c), _
             Cluster(SOUND_O, CONSONANT, "ង"c, VOWEL, "ា"c), _
             Cluster(SOUND_A, CONSONANT, "ប"c, CONSONANT_SHIFTER, "៊"c), _
-            Cluster(SOUND_A, CONSONANT, "ក"c, SUB_SCRIPT1, "ត"c, SUB_SCRIPT2, "ម"c)))
+            Cluster(SOUND_A, CONSONANT, "ក"c, SUB_SCRIPT1, "ត"c, SUB_SCRIPT2, "ម"c), _
+            Cluster(SOUND_A, CONSONANT, "ក"c, ROBAT, "៌"c, VOWEL, "ា"c), _
+            Cluster(NO_SOUND, CONSONANT, "ឥ"c)))
+        ' A consonant rule's alternate sound shifts the first subscript and copies the base consonant.
+        Assert.Equal("កទម", Outputs(Load("1 %**** = ^@@@@"), _
+            Cluster(SOUND_A, CONSONANT, "ក"c, SUB_SCRIPT1, "ត"c, SUB_SCRIPT2, "ម"c))(0))
     End Sub
 
     <Fact>
@@ -190,5 +196,7 @@ Public Class RuleEngineTests
         ' With two subscripts the first subscript decides, not the base consonant.
         Assert.Equal({-1, 0, -1}, pruned(Cluster(SOUND_A, CONSONANT, "ក"c, SUB_SCRIPT1, "ស"c, SUB_SCRIPT2, "ម"c)))
         Assert.Equal({0, 0, 0}, pruned(Cluster(SOUND_O, CONSONANT, "ង"c, SUB_SCRIPT1, "ត"c, SUB_SCRIPT2, "ម"c)))
+        ' An independent vowel has no CoChar either.
+        Assert.Equal({-1, -1, -1}, pruned(Cluster(NO_SOUND, CONSONANT, "ឥ"c)))
     End Sub
 End Class
