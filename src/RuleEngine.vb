@@ -229,15 +229,15 @@ Public Class RuleEngine
     ByRef srn As Int32, ByRef vrn As Int32, ByVal kh As KCCBuffer)
         Try
             If vrn <> -1 AndAlso Me.vowelRules(vrn).mapping(0, _
-            CInt(RuleConsInfo.CONSONANT)) = _
+            RuleConsInfo.CONSONANT) = _
             RuleConsInfo.RIGHT_ALTERNATESOUND Then
 
             ElseIf crn <> -1 AndAlso Me.consonantRules(crn).mapping(0, _
-            CInt(RuleConsInfo.CONSONANT)) = _
+            RuleConsInfo.CONSONANT) = _
             RuleConsInfo.RIGHT_ALTERNATESOUND Then
 
             ElseIf srn <> -1 AndAlso Me.subscriptRules(srn).mapping(0, _
-            CInt(RuleConsInfo.CONSONANT)) = _
+            RuleConsInfo.CONSONANT) = _
             RuleConsInfo.RIGHT_ALTERNATESOUND Then
 
             Else
@@ -249,17 +249,17 @@ Public Class RuleEngine
               DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), Consonant).CoChar = Chr(0)) OrElse _
               TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.IndependentVowel Then
                 If vrn <> -1 AndAlso Me.vowelRules(vrn).mapping(0, _
-                CInt(RuleConsInfo.CONSONANT)) = _
+                RuleConsInfo.CONSONANT) = _
                 RuleConsInfo.RIGHT_ALTERNATESOUND Then
                     vrn = -1
                 End If
                 If crn <> -1 AndAlso Me.consonantRules(crn).mapping( _
-                0, CInt(RuleConsInfo.CONSONANT)) = _
+                0, RuleConsInfo.CONSONANT) = _
                 RuleConsInfo.RIGHT_ALTERNATESOUND Then
                     crn = -1
                 End If
                 If srn <> -1 AndAlso Me.subscriptRules(srn).mapping( _
-                0, CInt(RuleConsInfo.CONSONANT)) = _
+                0, RuleConsInfo.CONSONANT) = _
                 RuleConsInfo.RIGHT_ALTERNATESOUND Then
                     srn = -1
                 End If
@@ -320,7 +320,7 @@ Public Class RuleEngine
                     End If
                     kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
 
-                ElseIf Me.subscriptRules(srn).mapping(0, CInt(RuleConsInfo.SUBSCRIPT)) = RuleConsInfo.RIGHT_SAME Then
+                ElseIf Me.subscriptRules(srn).mapping(0, RuleConsInfo.SUBSCRIPT) = RuleConsInfo.RIGHT_SAME Then
 
                     ' RIGHT_SAME produces the same output as having no subscript rule.
                     If DirectCast(kccgen.chrRecognizer.getCharacter(CChar(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code)), PLCKCCDetector.Consonant).CoChar <> Chr(0) Then
@@ -330,13 +330,13 @@ Public Class RuleEngine
                     End If
                     kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
 
-                ElseIf Me.subscriptRules(srn).mapping(0, CInt(RuleConsInfo.SUBSCRIPT)) = RuleConsInfo.RIGHT_NOT_EXIST Then
+                ElseIf Me.subscriptRules(srn).mapping(0, RuleConsInfo.SUBSCRIPT) = RuleConsInfo.RIGHT_NOT_EXIST Then
 
                     ' RIGHT_NOT_EXIST: a first subscript equal to the rule's left-hand
                     ' subscript is left out; any other first subscript is converted as above.
                     ' The second subscript is left out under the same test on its own code.
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)) IsNot Nothing AndAlso _
-                    kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code <> Me.subscriptRules(srn).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
+                    kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code <> Me.subscriptRules(srn).rule(0, RuleConsInfo.SUBSCRIPT) Then
                         If DirectCast(kccgen.chrRecognizer.getCharacter(CChar(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code)), PLCKCCDetector.Consonant).CoChar <> Chr(0) Then
                             kcbuffers += DirectCast(kccgen.chrRecognizer.getCharacter(CChar(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code)), PLCKCCDetector.Consonant).CoChar
                         Else
@@ -344,7 +344,7 @@ Public Class RuleEngine
                         End If
                     End If
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)) IsNot Nothing AndAlso _
-                    kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code <> Me.subscriptRules(srn).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
+                    kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code <> Me.subscriptRules(srn).rule(0, RuleConsInfo.SUBSCRIPT) Then
                         kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
                     End If
                 Else
@@ -352,10 +352,10 @@ Public Class RuleEngine
                     ' the mapped character is looked up and its CoChar is used. If that CoChar
                     ' is Chr(0), the original first subscript code is written instead of the
                     ' mapped one.
-                    If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code = Me.subscriptRules(srn).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
+                    If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code = Me.subscriptRules(srn).rule(0, RuleConsInfo.SUBSCRIPT) Then
                         'Convert SubScript @ varia to be missing by adding a subscript TA Take
-                        If DirectCast(kccgen.chrRecognizer.getCharacter(Me.subscriptRules(srn).mapping(0, CInt(RuleConsInfo.SUBSCRIPT))), PLCKCCDetector.Consonant).CoChar <> Chr(0) Then
-                            kcbuffers += DirectCast(kccgen.chrRecognizer.getCharacter(Me.subscriptRules(srn).mapping(0, CInt(RuleConsInfo.SUBSCRIPT))), PLCKCCDetector.Consonant).CoChar
+                        If DirectCast(kccgen.chrRecognizer.getCharacter(Me.subscriptRules(srn).mapping(0, RuleConsInfo.SUBSCRIPT)), PLCKCCDetector.Consonant).CoChar <> Chr(0) Then
+                            kcbuffers += DirectCast(kccgen.chrRecognizer.getCharacter(Me.subscriptRules(srn).mapping(0, RuleConsInfo.SUBSCRIPT)), PLCKCCDetector.Consonant).CoChar
                         Else
                             kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code
                         End If
@@ -369,8 +369,8 @@ Public Class RuleEngine
                     End If
                     ' Unlike the first subscript, the second one is replaced by the mapped
                     ' character itself, with no CoChar lookup.
-                    If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code = Me.subscriptRules(srn).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
-                        kcbuffers += Me.subscriptRules(srn).mapping(0, CInt(RuleConsInfo.SUBSCRIPT))
+                    If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code = Me.subscriptRules(srn).rule(0, RuleConsInfo.SUBSCRIPT) Then
+                        kcbuffers += Me.subscriptRules(srn).mapping(0, RuleConsInfo.SUBSCRIPT)
                     Else
                         kcbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
                     End If
@@ -413,17 +413,17 @@ Public Class RuleEngine
     ByVal vrn As Int32) As Boolean
         Try
             If vrn <> -1 AndAlso Me.vowelRules(vrn).mapping(0, _
-            CInt(RuleConsInfo.CONSONANT)) = _
+            RuleConsInfo.CONSONANT) = _
             RuleConsInfo.RIGHT_ALTERNATESOUND Then
                 Return True
             End If
             If crn <> -1 AndAlso Me.consonantRules(crn).mapping(0, _
-            CInt(RuleConsInfo.CONSONANT)) = _
+            RuleConsInfo.CONSONANT) = _
             RuleConsInfo.RIGHT_ALTERNATESOUND Then
                 Return True
             End If
             If srn <> -1 AndAlso Me.subscriptRules(srn).mapping(0, _
-            CInt(RuleConsInfo.CONSONANT)) = _
+            RuleConsInfo.CONSONANT) = _
             RuleConsInfo.RIGHT_ALTERNATESOUND Then
                 Return True
             End If
@@ -470,7 +470,7 @@ Public Class RuleEngine
                 ' cluster with two subscripts, where fillmainblock shifts the first subscript.
                 ' Any other value writes that mapped character.
                 temp = Me.consonantRules(ruleNumber).mapping(cbIndex, _
-                CInt(RuleConsInfo.CONSONANT))
+                RuleConsInfo.CONSONANT)
                 '<----------- CASE DECOMPOSING-------->
                 If temp = RuleConsInfo.RIGHT_NOT_EXIST Then
                     '<--------- CASE COMPOSITION---------->
@@ -484,10 +484,10 @@ Public Class RuleEngine
                     End If
                 Else
                     If Me.consonantRules(ruleNumber).mapping(cbIndex, _
-                    CInt(RuleConsInfo.CONSONANT)) <> "" Then
+                    RuleConsInfo.CONSONANT) <> "" Then
 
                         conbuffers += Me.consonantRules(ruleNumber).mapping(cbIndex, _
-                        CInt(RuleConsInfo.CONSONANT))
+                        RuleConsInfo.CONSONANT)
                     End If
                 End If
             End If
@@ -526,7 +526,7 @@ Public Class RuleEngine
                 End If
                 'FOR GENERAL CASE
             Else
-                If Me.subscriptRules(ruleNumber).mapping(0, CInt(RuleConsInfo.SUBSCRIPT)) = RuleConsInfo.RIGHT_SAME Then
+                If Me.subscriptRules(ruleNumber).mapping(0, RuleConsInfo.SUBSCRIPT) = RuleConsInfo.RIGHT_SAME Then
                     'for copy mode: like ka-kuuka
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)) IsNot Nothing Then
                         sbbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code
@@ -535,36 +535,36 @@ Public Class RuleEngine
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)) IsNot Nothing Then
                         sbbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
                     End If
-                ElseIf Me.subscriptRules(ruleNumber).mapping(0, CInt(RuleConsInfo.SUBSCRIPT)) = RuleConsInfo.RIGHT_NOT_EXIST Then
+                ElseIf Me.subscriptRules(ruleNumber).mapping(0, RuleConsInfo.SUBSCRIPT) = RuleConsInfo.RIGHT_NOT_EXIST Then
                     'For such as           k-a-aa
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)) IsNot Nothing AndAlso _
                       kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code <> _
-                      Me.subscriptRules(ruleNumber).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
+                      Me.subscriptRules(ruleNumber).rule(0, RuleConsInfo.SUBSCRIPT) Then
                         ''Get only when it is not equal to the rule on the left
                         sbbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code
                     End If
 
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)) IsNot Nothing AndAlso _
                        kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code <> _
-                      Me.subscriptRules(ruleNumber).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
+                      Me.subscriptRules(ruleNumber).rule(0, RuleConsInfo.SUBSCRIPT) Then
                         ''Get only when it is not equal to the rule on the left
                         sbbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
                     End If
                 Else
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)) IsNot Nothing Then
                         If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code = _
-                           Me.subscriptRules(ruleNumber).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
+                           Me.subscriptRules(ruleNumber).rule(0, RuleConsInfo.SUBSCRIPT) Then
                             'Maping subscript here
-                            sbbuffers += Me.subscriptRules(ruleNumber).mapping(0, CInt(RuleConsInfo.SUBSCRIPT))
+                            sbbuffers += Me.subscriptRules(ruleNumber).mapping(0, RuleConsInfo.SUBSCRIPT)
                         Else
                             sbbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code
                         End If
                     End If
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)) IsNot Nothing Then
                         If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code = _
-                           Me.subscriptRules(ruleNumber).rule(0, CInt(RuleConsInfo.SUBSCRIPT)) Then
+                           Me.subscriptRules(ruleNumber).rule(0, RuleConsInfo.SUBSCRIPT) Then
                             sbbuffers += Me.subscriptRules(ruleNumber).mapping(0, _
-                            CInt(RuleConsInfo.SUBSCRIPT))
+                            RuleConsInfo.SUBSCRIPT)
                         Else
                             sbbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT2)).code
                         End If
@@ -615,7 +615,7 @@ Public Class RuleEngine
                 ' RIGHT_SAME copies the cluster's vowel, RIGHT_NOT_EXIST writes nothing, and
                 ' any other value writes the mapped character.
                 temp2 = Me.vowelRules(ruleNumber).mapping(0, _
-                CInt(RuleConsInfo.VOWEL))
+                RuleConsInfo.VOWEL)
                 If temp2 = RuleConsInfo.RIGHT_SAME Then
                     'for copy mode: if the mapping is @ , then
                     'the width is also the same, it is like k-a-aa
@@ -626,8 +626,8 @@ Public Class RuleEngine
                 ElseIf temp2 = RuleConsInfo.RIGHT_NOT_EXIST Then
                     'Do Nothing
                 Else
-                    If Me.vowelRules(ruleNumber).mapping(0, CInt(RuleConsInfo.VOWEL)) <> "" Then
-                        vwbuffers += Me.vowelRules(ruleNumber).mapping(0, CInt(RuleConsInfo.VOWEL))
+                    If Me.vowelRules(ruleNumber).mapping(0, RuleConsInfo.VOWEL) <> "" Then
+                        vwbuffers += Me.vowelRules(ruleNumber).mapping(0, RuleConsInfo.VOWEL)
                     End If
                 End If
                 'increase the next index that is done intentially
@@ -638,14 +638,14 @@ Public Class RuleEngine
                     ' advances the caller's index by one, through the ByRef chain from
                     ' fillBuffer. A rule with a single row, or with any other value in row 1,
                     ' leaves index unchanged.
-                    If Me.vowelRules(ruleNumber).mapping(1, CInt(RuleConsInfo.CONSONANT)) = RuleConsInfo.RIGHT_NOT_EXIST AndAlso Me.vowelRules(ruleNumber).mapping(1, CInt(RuleConsInfo.SUBSCRIPT)) = RuleConsInfo.RIGHT_NOT_EXIST AndAlso Me.vowelRules(ruleNumber).mapping(1, CInt(RuleConsInfo.CONSONANT_SHIFTER)) = RuleConsInfo.RIGHT_NOT_EXIST AndAlso Me.vowelRules(ruleNumber).mapping(1, CInt(RuleConsInfo.VOWEL)) = RuleConsInfo.RIGHT_NOT_EXIST AndAlso Me.vowelRules(ruleNumber).mapping(1, CInt(RuleConsInfo.VARIOUS_SIGN)) = RuleConsInfo.RIGHT_NOT_EXIST Then
+                    If Me.vowelRules(ruleNumber).mapping(1, RuleConsInfo.CONSONANT) = RuleConsInfo.RIGHT_NOT_EXIST AndAlso Me.vowelRules(ruleNumber).mapping(1, RuleConsInfo.SUBSCRIPT) = RuleConsInfo.RIGHT_NOT_EXIST AndAlso Me.vowelRules(ruleNumber).mapping(1, RuleConsInfo.CONSONANT_SHIFTER) = RuleConsInfo.RIGHT_NOT_EXIST AndAlso Me.vowelRules(ruleNumber).mapping(1, RuleConsInfo.VOWEL) = RuleConsInfo.RIGHT_NOT_EXIST AndAlso Me.vowelRules(ruleNumber).mapping(1, RuleConsInfo.VARIOUS_SIGN) = RuleConsInfo.RIGHT_NOT_EXIST Then
                         index = index + 1
                     End If
                 End If
                 ' The various-sign column works like the subscript rules: RIGHT_SAME copies
                 ' the signs, and RIGHT_NOT_EXIST leaves out signs equal to the rule's left
                 ' side. Any other value replaces each matching sign with the mapped character.
-                Select Case Me.vowelRules(ruleNumber).mapping(0, CInt(RuleConsInfo.VARIOUS_SIGN))
+                Select Case Me.vowelRules(ruleNumber).mapping(0, RuleConsInfo.VARIOUS_SIGN)
                     Case RuleConsInfo.RIGHT_SAME
                         'Like k-a-aa
                         If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)) IsNot Nothing AndAlso Not DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)), VariousSign).Omittable Then
@@ -662,7 +662,7 @@ Public Class RuleEngine
                         ' the subscript is different
                         If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)) IsNot Nothing AndAlso Not DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)), VariousSign).Omittable Then
                             If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)).code <> _
-                            Me.vowelRules(ruleNumber).rule(0, CInt(RuleConsInfo.VARIOUS_SIGN)) Then
+                            Me.vowelRules(ruleNumber).rule(0, RuleConsInfo.VARIOUS_SIGN) Then
                                 ''Get only when it is not equal to the
                                 ' rule on the left
                                 vwbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)).code
@@ -673,7 +673,7 @@ Public Class RuleEngine
                         ' the subscript is different
                         If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_2)) IsNot Nothing AndAlso Not DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_2)), VariousSign).Omittable Then
                             If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_2)).code <> _
-                            Me.vowelRules(ruleNumber).rule(0, CInt(RuleConsInfo.VARIOUS_SIGN)) Then
+                            Me.vowelRules(ruleNumber).rule(0, RuleConsInfo.VARIOUS_SIGN) Then
                                 ''Get only when it is not equal to the
                                 ' rule  on the left
                                 vwbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_2)).code
@@ -685,11 +685,11 @@ Public Class RuleEngine
                         ' match the rule are filtered by Omittable.
                         If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)) IsNot Nothing Then
                             If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)).code = _
-                            Me.vowelRules(ruleNumber).rule(0, CInt(RuleConsInfo.VARIOUS_SIGN)) Then
+                            Me.vowelRules(ruleNumber).rule(0, RuleConsInfo.VARIOUS_SIGN) Then
                                 'Maping subscript here
                                 vwbuffers = vwbuffers & _
                                 Me.vowelRules(ruleNumber).mapping(0, _
-                                CInt(RuleConsInfo.VARIOUS_SIGN))
+                                RuleConsInfo.VARIOUS_SIGN)
                             Else
                                 If Not DirectCast(kh.kh( _
                                 CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_1)), _
@@ -704,10 +704,10 @@ Public Class RuleEngine
                         If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_2)) IsNot Nothing Then
                             If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_2)).code = _
                             Me.vowelRules(ruleNumber).rule(0, _
-                            CInt(RuleConsInfo.VARIOUS_SIGN)) Then
+                            RuleConsInfo.VARIOUS_SIGN) Then
 
                                 vwbuffers += Me.vowelRules(ruleNumber).mapping(0, _
-                                CInt(RuleConsInfo.VARIOUS_SIGN))
+                                RuleConsInfo.VARIOUS_SIGN)
                             Else
                                 If Not DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VARIOUS_SIGN_2)), VariousSign).Omittable Then
                                     vwbuffers &= kh.kh( _
@@ -745,17 +745,17 @@ Public Class RuleEngine
                     If DirectCast(kccgen.chrRecognizer.getCharacter( _
                     CChar(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.SUB_SCRIPT1)).code)), PLCKCCDetector.Consonant).CoChar = Chr(0) Then
                         If vrn <> -1 AndAlso Me.vowelRules(vrn).mapping(0, _
-                        CInt(RuleConsInfo.CONSONANT)) = _
+                        RuleConsInfo.CONSONANT) = _
                         RuleConsInfo.RIGHT_ALTERNATESOUND Then
                             vrn = -1
                         End If
                         If crn <> -1 AndAlso Me.consonantRules(crn).mapping _
-                        (0, CInt(RuleConsInfo.CONSONANT)) = _
+                        (0, RuleConsInfo.CONSONANT) = _
                         RuleConsInfo.RIGHT_ALTERNATESOUND Then
                             crn = -1
                         End If
                         If srn <> -1 AndAlso Me.subscriptRules(srn).mapping( _
-                        0, CInt(RuleConsInfo.CONSONANT)) = _
+                        0, RuleConsInfo.CONSONANT) = _
                         RuleConsInfo.RIGHT_ALTERNATESOUND Then
                             srn = -1
                         End If
@@ -766,15 +766,15 @@ Public Class RuleEngine
                     DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), Consonant).CoChar = Chr(0)) OrElse _
                     TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.IndependentVowel Then
                         If vrn <> -1 AndAlso Me.vowelRules(vrn).mapping(0, _
-                        CInt(RuleConsInfo.CONSONANT)) = RuleConsInfo.RIGHT_ALTERNATESOUND Then
+                        RuleConsInfo.CONSONANT) = RuleConsInfo.RIGHT_ALTERNATESOUND Then
                             vrn = -1
                         End If
                         If crn <> -1 AndAlso Me.consonantRules(crn).mapping( _
-                        0, CInt(RuleConsInfo.CONSONANT)) = RuleConsInfo.RIGHT_ALTERNATESOUND Then
+                        0, RuleConsInfo.CONSONANT) = RuleConsInfo.RIGHT_ALTERNATESOUND Then
                             crn = -1
                         End If
                         If srn <> -1 AndAlso Me.subscriptRules(srn).mapping( _
-                        0, CInt(RuleConsInfo.CONSONANT)) = RuleConsInfo.RIGHT_ALTERNATESOUND Then
+                        0, RuleConsInfo.CONSONANT) = RuleConsInfo.RIGHT_ALTERNATESOUND Then
                             srn = -1
                         End If
                     End If
