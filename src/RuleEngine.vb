@@ -96,18 +96,15 @@ Public Class RuleEngine
                     ' array and discards the rules already stored in it.
                     Select Case s.Substring(0, 1)
                         Case "C"
-                            Dim fields(1) As String
-                            fields = s.Split(ControlChars.Tab)
+                            Dim fields As String() = s.Split(ControlChars.Tab)
                             consonantRules = _
                             New Rule(CInt(fields(1)) - 1) {}
                         Case "S"
-                            Dim fields(1) As String
-                            fields = s.Split(ControlChars.Tab)
+                            Dim fields As String() = s.Split(ControlChars.Tab)
                             subscriptRules = _
                             New Rule(CInt(fields(1)) - 1) {}
                         Case "V"
-                            Dim fields(1) As String
-                            fields = s.Split(ControlChars.Tab)
+                            Dim fields As String() = s.Split(ControlChars.Tab)
                             vowelRules = _
                             New Rule(CInt(fields(1)) - 1) {}
                     End Select
@@ -440,7 +437,7 @@ Public Class RuleEngine
      ByRef index As Int32) As String
         Dim cbIndex As Int32
         Dim conbuffers As String
-        Dim temp As Char
+        Dim consonantMapping As Char
         Try
             '<------------NOT MACHED BY ANY RULES ------------------>
             If ruleNumber = -1 Then
@@ -464,17 +461,17 @@ Public Class RuleEngine
                 Else
                     cbIndex = 1
                 End If
-                ' temp selects one of three outcomes. RIGHT_NOT_EXIST writes no consonant,
+                ' consonantMapping selects one of three outcomes. RIGHT_NOT_EXIST writes no consonant,
                 ' though the robat is still appended below. RIGHT_SAME copies the cluster's
                 ' own consonant, as does RIGHT_ALTERNATESOUND, which reaches here only for a
                 ' cluster with two subscripts, where fillmainblock shifts the first subscript.
                 ' Any other value writes that mapped character.
-                temp = Me.consonantRules(ruleNumber).mapping(cbIndex, _
+                consonantMapping = Me.consonantRules(ruleNumber).mapping(cbIndex, _
                 RuleConsInfo.CONSONANT)
                 '<----------- CASE DECOMPOSING-------->
-                If temp = RuleConsInfo.RIGHT_NOT_EXIST Then
+                If consonantMapping = RuleConsInfo.RIGHT_NOT_EXIST Then
                     '<--------- CASE COMPOSITION---------->
-                ElseIf temp = RuleConsInfo.RIGHT_SAME OrElse temp = RuleConsInfo.RIGHT_ALTERNATESOUND Then
+                ElseIf consonantMapping = RuleConsInfo.RIGHT_SAME OrElse consonantMapping = RuleConsInfo.RIGHT_ALTERNATESOUND Then
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) IsNot Nothing Then
                         If TypeOf kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)) Is PLCKCCDetector.IndependentVowel Then
                             conbuffers += DirectCast(kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.CONSONANT)), IndependentVowel).SimSound
@@ -590,7 +587,7 @@ Public Class RuleEngine
     Private Function fillVowelBuffer(ByRef kh As KCCBuffer, _
      ByVal ruleNumber As Int32, ByRef index As Int32)
         Dim vwbuffers As String
-        Dim temp2 As Char
+        Dim vowelMapping As Char
         Try
             ' Without a rule the vowel is copied, but various signs marked Omittable are still
             ' left out; only non-omittable signs reach the output.
@@ -614,16 +611,16 @@ Public Class RuleEngine
                 ' The vowel column of the first mapping row decides the vowel output.
                 ' RIGHT_SAME copies the cluster's vowel, RIGHT_NOT_EXIST writes nothing, and
                 ' any other value writes the mapped character.
-                temp2 = Me.vowelRules(ruleNumber).mapping(0, _
+                vowelMapping = Me.vowelRules(ruleNumber).mapping(0, _
                 RuleConsInfo.VOWEL)
-                If temp2 = RuleConsInfo.RIGHT_SAME Then
+                If vowelMapping = RuleConsInfo.RIGHT_SAME Then
                     'for copy mode: if the mapping is @ , then
                     'the width is also the same, it is like k-a-aa
                     'but handling with the arrayindex
                     If kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VOWEL)) IsNot Nothing Then
                         vwbuffers &= kh.kh(CInt(PLCKCCDetector.KCCBufferInfo.VOWEL)).code
                     End If
-                ElseIf temp2 = RuleConsInfo.RIGHT_NOT_EXIST Then
+                ElseIf vowelMapping = RuleConsInfo.RIGHT_NOT_EXIST Then
                     'Do Nothing
                 Else
                     If Me.vowelRules(ruleNumber).mapping(0, RuleConsInfo.VOWEL) <> "" Then
